@@ -124,7 +124,7 @@ Public Class FormWeWy
             Dim Czytniklocal As OdbcDataReader = Polecenie.ExecuteReader()
             While Czytniklocal.Read() = True
                 Dim Nazwa As String = Trim(Czytniklocal.Item("Nazwa") & " ")
-                CheckedListaGrup.Items.Add(Nazwa, OdczytParam("Asortymenty", Nazwa, False))
+                CheckedListaGrup.Items.Add(Nazwa, CType(OdczytParam("Asortymenty", Nazwa, "False"), Boolean))
             End While
             Czytniklocal.Close()
 
