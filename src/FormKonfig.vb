@@ -300,7 +300,7 @@ Public Class FormKonfig
             ZapiszParam("Konfiguracja", "Katalog EDI", TextKatalogZPlikamiEDI.Text.Trim)
             ' The listener is stopped, and the main window re-reads the settings only after every
             ' value above has been written.
-            SerwerTCP.Stop()
+            SerwerTCP?.Stop()
             OknoGlowne.WczytajKonfiguracje()
             Me.Close()
         Catch ex As Exception

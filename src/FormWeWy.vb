@@ -1541,7 +1541,7 @@ Public Class FormWeWy
     Private Sub ZamknijApp()
         Przerwij = True
         ZamknijAplikacje = True
-        SerwerTCP.Stop()
+        SerwerTCP?.Stop()
         TimerSprwTle.Stop()
         IkonaTray.Icon = Nothing
         Close()
