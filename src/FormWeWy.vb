@@ -21,6 +21,7 @@ Public Class FormWeWy
     Private SeparatorDziesietny As String = Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.CurrencyDecimalSeparator
 
     Private Sub FormWeWy_Load(sender As Object, e As EventArgs) Handles Me.Load
+        If OknoGlowne Is Me Then Exit Sub  ' Mono raises Load again when ShowInTaskbar (PokazUkryjApp) recreates the window
         PanelWysuwany.BackColor = Color.White
         LblRodzajTransm.Text = ""
         OknoGlowne = Me

@@ -91,7 +91,7 @@ Public Class KomunikacjaTCP
 					Loop
 
 					If PolaczenieNawiazane Then
-						Do While KlientTCP.Connected And RozlaczKolektor = False
+						Do While KlientTCP.Connected And RozlaczKolektor = False And ZamknijAplikacje = False
 							Threading.Thread.Sleep(50)
 							If LiczTCPNoop >= 100 Then
 								StrumienTCP.WriteByte(32)

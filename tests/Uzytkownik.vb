@@ -52,6 +52,7 @@ Public Module Uzytkownik
         OknoGlowne = Nothing
         DaneKolektora = Nothing
         SerwerTCP = Nothing
+        JsonOptions = New Text.Json.JsonSerializerOptions
         Dim Watek As New Thread(Sub() GetType(FormWeWy).Assembly.EntryPoint.Invoke(Nothing, New Object() {New String() {}}))
         Watek.SetApartmentState(ApartmentState.STA)
         Watek.Start()
@@ -150,6 +151,37 @@ Public Module Uzytkownik
     Public Function OtworzKonfiguracje(Okno As FormWeWy) As FormKonfig
         Wykonaj(Okno, Sub() Okno.MenuKonfiguracja.PerformClick())
         Return Formularz(Of FormKonfig)()
+    End Function
+
+    ''' <summary>A memory for the collector stand-in (stubs/Kolektor), saved to a new file.</summary>
+    Public Function NowaPamiec(Optional Zmiana As Action(Of PamiecKolektora) = Nothing) As String
+        Dim Pamiec As New PamiecKolektora With {.FriendlyName = "Kolektor testowy", .SerialNumber = "SN" & Guid.NewGuid.ToString("N").Substring(0, 8), .AppVersion = "2.4.1"}
+        If Zmiana IsNot Nothing Then Zmiana(Pamiec)
+        Dim Plik = IO.Path.Combine(IO.Path.GetTempPath(), "kolektor-" & Guid.NewGuid.ToString("N") & ".json")
+        Kolektor.Zapisz(Pamiec, Plik)
+        Return Plik
+    End Function
+
+    ''' <summary>
+    ''' Connects the collector stand-in with the given memory, as a device does, and returns its
+    ''' thread once the main window shows the collector. The thread ends with the connection.
+    ''' </summary>
+    Public Function Podlacz(Okno As FormWeWy, Plik As String, Optional CzekajNaOkno As Boolean = True) As Thread
+        Dim Watek As New Thread(Sub()
+                                    Do
+                                        Try
+                                            Kolektor.Obsluz(Plik, "127.0.0.1", 4040, IO.TextWriter.Null)
+                                            Exit Do
+                                        Catch ex As Net.Sockets.SocketException When ex.SocketErrorCode = Net.Sockets.SocketError.ConnectionRefused
+                                            Thread.Sleep(100)
+                                        Catch ex As Exception
+                                            Exit Do
+                                        End Try
+                                    Loop
+                                End Sub) With {.IsBackground = True}
+        Watek.Start()
+        If CzekajNaOkno Then Sprawdz(Okno, Sub() Assert.NotEqual("---", Okno.LblNumerSeryjny.Text))
+        Return Watek
     End Function
 
 End Module
