@@ -1,6 +1,6 @@
 -- Made-up data for the database stand-in.
 INSERT INTO Asort VALUES (1, 'Napoje'), (2, 'Słodycze');
-INSERT INTO Magazyn VALUES (1, 'Sklep'), (2, 'Magazyn główny');
+INSERT INTO Magazyn VALUES (1, 'Sklep'), (2, 'Magazyn główny'), (3, 'Hurtownia');
 INSERT INTO JM VALUES (1, 'szt.'), (2, 'kg'), (3, 'zgrz.');
 INSERT INTO Kontrahent VALUES (1, 'Tłocznia Soków Sp. z o.o.');
 

@@ -16,7 +16,7 @@ Public Class KonfiguracjaTests
             Sprawdz(Konfig, Sub()
                               Assert.Equal({"sklep"}, Konfig.ComboPolaczeniePCM.Items.Cast(Of String))
                               Assert.Equal("sklep", Konfig.ComboPolaczeniePCM.Text)
-                              Assert.Equal({"<<Wybierz>>", "Sklep", "Magazyn główny"}, Konfig.ComboMagazyn.Items.Cast(Of String))
+                              Assert.Equal({"<<Wybierz>>", "Sklep", "Magazyn główny", "Hurtownia"}, Konfig.ComboMagazyn.Items.Cast(Of String))
                               Assert.Equal("Sklep", Konfig.ComboMagazyn.Text)
                               Assert.Equal({"Napoje", "Słodycze"}, Konfig.CheckedListaGrup.Items.Cast(Of String))
                               Assert.Equal({"Słodycze"}, Konfig.CheckedListaGrup.CheckedItems.Cast(Of String))

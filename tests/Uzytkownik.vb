@@ -184,4 +184,17 @@ Public Module Uzytkownik
         Return Watek
     End Function
 
+    ''' <summary>Changes the database stand-in through the ODBC driver that the program uses.</summary>
+    Public Sub Baza(Sql As String, ParamArray Wartosci As Object())
+        Using Polaczenie As New Data.Odbc.OdbcConnection("Driver={SQL Server};Server=localhost;Database=pcmarket;Uid=sa;Pwd=" & HasloBazy & ";")
+            Polaczenie.Open()
+            Using Polecenie As New Data.Odbc.OdbcCommand(Sql, Polaczenie)
+                For Each Wartosc In Wartosci
+                    Polecenie.Parameters.AddWithValue("?", Wartosc)
+                Next
+                Polecenie.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
 End Module
