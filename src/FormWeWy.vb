@@ -1448,7 +1448,7 @@ Public Class FormWeWy
                             Dim NazwaKlienta As String = Dok.CustomerName & Dok.CustomerNIP
                             If Dok.CustomerName <> "" And Dok.CustomerNIP <> "" Then NazwaKlienta = Dok.CustomerName & ", " & Dok.CustomerNIP
                             If NazwaKlienta <> "" Then NazwaKlienta = " (" & NazwaKlienta & ")"
-                            Sciezka = KatalogEdi & "Doc_" & Dok.DocType & " " & NazPliku(Dok.DocNumber & NazwaKlienta) & ".txt"
+                            Sciezka = KatalogEdi & "Doc_" & NazPliku(Dok.DocType) & " " & NazPliku(Dok.DocNumber & NazwaKlienta) & ".txt"
                             SprawdzNazwePliku(Sciezka)
                             fs = IO.File.Open(Sciezka, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.Read)
                         Case "Własny dok.", "Własny", "Wlasny"
