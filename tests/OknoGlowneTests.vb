@@ -30,4 +30,23 @@ Public Class OknoGlowneTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub PanelPrzyciskowWysuwaSieIWraca()
+        Skonfiguruj()
+        Dim Okno = Uruchom()
+        Try
+            Podlacz(Okno, NowaPamiec())
+            Dim Lewy = Odczytaj(Okno, Function() Okno.PanelWysuwany.Left)
+            Ustaw(Okno, Sub() Okno.ButWysun.PerformClick())
+            Ustaw(Okno, Sub()
+                            Assert.Equal(">", Okno.ButWysun.Text)
+                            Assert.Equal(Lewy - (Okno.PanelWysuwany.Width - Okno.ButWysun.Right), Okno.PanelWysuwany.Left)
+                        End Sub)
+            Ustaw(Okno, Sub() Okno.ButWysun.PerformClick())
+            Ustaw(Okno, Sub() Assert.Equal({"<", Lewy.ToString}, {Okno.ButWysun.Text, Okno.PanelWysuwany.Left.ToString}))
+        Finally
+            Zamknij()
+        End Try
+    End Sub
+
 End Class
