@@ -6,10 +6,6 @@ Imports System.Threading
 ''' <summary>Connecting, status, clearing, disconnecting and the tray (jobs 2, 3, 7, 8, 11-13).</summary>
 Public Class KolektorTests
 
-    Private Shared Function Pamiec(Plik As String) As PamiecKolektora
-        Return Kolektor.Wczytaj(Plik)
-    End Function
-
     Private Shared Function Produkt(Kod As String) As EtDrukProduct
         Return New EtDrukProduct With {.code = Kod, .name = "Towar " & Kod}
     End Function
@@ -55,7 +51,7 @@ Public Class KolektorTests
         Try
             Dim Plik = PelnaPamiec()
             Podlacz(Okno, Plik)
-            Dim Zmieniona = Pamiec(Plik)
+            Dim Zmieniona = Kolektor.Wczytaj(Plik)
             Zmieniona.Documents.Documents.Add(Dokument("4/2026"))
             Zmieniona.FriendlyName = "Kolektor magazyn"
             Kolektor.Zapisz(Zmieniona, Plik)
@@ -75,12 +71,12 @@ Public Class KolektorTests
             Podlacz(Okno, Plik)
             Kliknij(Okno.ButKasujBaze)
             Assert.Contains("Liczba towarów: 2", Odpowiedz("No"))
-            Assert.Equal(2, Pamiec(Plik).Products.Count)
+            Assert.Equal(2, Kolektor.Wczytaj(Plik).Products.Count)
             Kliknij(Okno.ButKasujBaze)
             Odpowiedz("Yes")
             Sprawdz(Okno, Sub() Assert.Equal({"0", "(brak)"}, {Okno.LblIleTowarow.Text, Okno.LblDataBazyDanychKolekt.Text}))
-            Assert.Empty(Pamiec(Plik).Products)
-            Assert.Equal(3, Pamiec(Plik).Documents.Documents.Count)
+            Assert.Empty(Kolektor.Wczytaj(Plik).Products)
+            Assert.Equal(3, Kolektor.Wczytaj(Plik).Documents.Documents.Count)
         Finally
             Zamknij()
         End Try
@@ -96,8 +92,8 @@ Public Class KolektorTests
             Kliknij(Okno.ButKasujDokumenty)
             Assert.Contains("Liczba dokumentów: 3", Odpowiedz("Yes"))
             Assert.Equal("Kasowanie zakończone powodzeniem", Odpowiedz("OK"))
-            Assert.Empty(Pamiec(Plik).Documents.Documents)
-            Assert.Equal(2, Pamiec(Plik).Products.Count)
+            Assert.Empty(Kolektor.Wczytaj(Plik).Documents.Documents)
+            Assert.Equal(2, Kolektor.Wczytaj(Plik).Products.Count)
             Sprawdz(Okno, Sub() Assert.Equal("0", Okno.LblIleDokumentow.Text))
         Finally
             Zamknij()

@@ -1,16 +1,12 @@
 ''' <summary>Sending products to the collector: all, only active, changes (jobs 4-6).</summary>
 Public Class WysylanieTests
 
-    Private Shared Function Pamiec(Plik As String) As PamiecKolektora
-        Return Kolektor.Wczytaj(Plik)
-    End Function
-
     Private Shared Function Kody(Plik As String) As String()
-        Return Pamiec(Plik).Products.Select(Function(p) p.code).OrderBy(Function(k) k).ToArray
+        Return Kolektor.Wczytaj(Plik).Products.Select(Function(p) p.code).OrderBy(Function(k) k).ToArray
     End Function
 
     Private Shared Function Towar(Plik As String, Kod As String) As EtDrukProduct
-        Return Pamiec(Plik).Products.Single(Function(p) p.code = Kod)
+        Return Kolektor.Wczytaj(Plik).Products.Single(Function(p) p.code = Kod)
     End Function
 
     ''' <summary>Clicks a send button and returns the closing message, answering the question about clearing first.</summary>
@@ -25,7 +21,7 @@ Public Class WysylanieTests
     End Function
 
     Private Shared Function KopiaLokalna(Plik As String) As String
-        Return IO.Path.GetDirectoryName(Application.LocalUserAppDataPath) & "/Baza " & Pamiec(Plik).SerialNumber & ".txt"
+        Return IO.Path.GetDirectoryName(Application.LocalUserAppDataPath) & "/Baza " & Kolektor.Wczytaj(Plik).SerialNumber & ".txt"
     End Function
 
     Private Shared ReadOnly Wszystkie As String() = {"5900000000011", "5900000000028", "5900000000035", "5900000000042", "5900000000066", "5900000000073"}
@@ -49,7 +45,7 @@ Public Class WysylanieTests
                           Sok.conversion_factor?.ToString(Globalization.CultureInfo.InvariantCulture), Sok.manufacturer, Sok.cku, Sok.id, Sok.last_store_update})
             Assert.Equal(7.38D, CDec(Towar(Plik, "5900000000028").selling_price))
             Assert.Equal("zw.", Towar(Plik, "5900000000073").vat_rate)
-            Dim DataBazy = Date.ParseExact(Pamiec(Plik).DataBaseDate, "yyyy-MM-dd HH:mm:ss", Nothing)
+            Dim DataBazy = Date.ParseExact(Kolektor.Wczytaj(Plik).DataBaseDate, "yyyy-MM-dd HH:mm:ss", Nothing)
             Assert.InRange(DataBazy, Przed, Date.Now.AddSeconds(2))
             Sprawdz(Okno, Sub() Assert.Equal("6", Okno.LblIleTowarow.Text))
         Finally
@@ -128,7 +124,7 @@ Public Class WysylanieTests
             Wyslij(Okno.ButWyslijWszystko)
             Assert.True(IO.File.Exists(KopiaLokalna(Plik)))
             Dim Usun = Sub(Kod As String, NowaData As String)
-                           Dim P = Pamiec(Plik)
+                           Dim P = Kolektor.Wczytaj(Plik)
                            P.Products.RemoveAll(Function(t) t.code = Kod)
                            If NowaData IsNot Nothing Then P.DataBaseDate = NowaData
                            Kolektor.Zapisz(P, Plik)
