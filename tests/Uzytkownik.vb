@@ -56,7 +56,7 @@ Public Module Uzytkownik
         Dim Watek As New Thread(Sub() GetType(FormWeWy).Assembly.EntryPoint.Invoke(Nothing, New Object() {New String() {}}))
         Watek.SetApartmentState(ApartmentState.STA)
         Watek.Start()
-        Czekaj(Function() OknoGlowne IsNot Nothing AndAlso OknoGlowne.IsHandleCreated AndAlso (OknoGlowne.Visible Or Not Pokazane))
+        Czekaj(Function() OknoGlowne IsNot Nothing AndAlso OknoGlowne.IsHandleCreated AndAlso (Zaladowany(OknoGlowne) Or Not Pokazane))
         Return OknoGlowne
     End Function
 
@@ -73,14 +73,28 @@ Public Module Uzytkownik
         Thread.Sleep(1500)
     End Sub
 
+    ''' <summary>
+    ''' Mono shows a form before its Load has run, so a user's first click could come before it;
+    ''' the form tells it has loaded in a field of its own.
+    ''' </summary>
+    Private Function Zaladowany(Okno As Form) As Boolean
+        Return Okno.Visible AndAlso CBool(GetType(Form).GetField("is_loaded", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Okno))
+    End Function
+
+    ''' <summary>Waits while Mono recreates the window's handle (ShowInTaskbar does that).</summary>
+    Private Function Uchwyt(Okno As Control) As Control
+        Czekaj(Function() Okno.IsHandleCreated)
+        Return Okno
+    End Function
+
     ''' <summary>Runs an action on the window's thread without waiting for it, as a click does.</summary>
     Public Sub Wykonaj(Okno As Control, Akcja As Action)
-        Okno.BeginInvoke(Akcja)
+        Uchwyt(Okno).BeginInvoke(Akcja)
     End Sub
 
     ''' <summary>Changes something on the window's thread and waits until it is done.</summary>
     Public Sub Ustaw(Okno As Control, Akcja As Action)
-        Okno.Invoke(Akcja)
+        Uchwyt(Okno).Invoke(Akcja)
     End Sub
 
     ''' <summary>
@@ -101,7 +115,7 @@ Public Module Uzytkownik
 
     ''' <summary>Reads something on the window's thread.</summary>
     Public Function Odczytaj(Of T)(Okno As Control, Odczyt As Func(Of T)) As T
-        Return CType(Okno.Invoke(Odczyt), T)
+        Return CType(Uchwyt(Okno).Invoke(Odczyt), T)
     End Function
 
     Public Sub Kliknij(Przycisk As Button)
@@ -121,7 +135,7 @@ Public Module Uzytkownik
         Dim Wynik As T = Nothing
         Czekaj(Function()
                    Try
-                       Wynik = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(f) f.Visible AndAlso (Warunek Is Nothing OrElse Warunek(f)))
+                       Wynik = Application.OpenForms.OfType(Of T).FirstOrDefault(Function(f) Zaladowany(f) AndAlso (Warunek Is Nothing OrElse Warunek(f)))
                    Catch ex As InvalidOperationException
                    End Try
                    Return Wynik IsNot Nothing
