@@ -91,7 +91,7 @@ Public Class FormWeWy
 
             Dim KomunikacjaTCP As New KomunikacjaTCP()
             Dim thReadKomunik As Threading.Thread = New Threading.Thread(AddressOf KomunikacjaTCP.Start)
-            thReadKomunik.Start()
+            If SerwerTCP Is Nothing Then thReadKomunik.Start() ' after Save the running listener, stopped there, starts again with the new settings
             TimerSprwTle.Start()
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("Wystąpił błąd podczas odczytu konfiguracji" & vbNewLine & "(" & ex.Message & ")", "Uwaga", MessageBoxButtons.OK, MessageBoxIcon.Warning)

@@ -135,6 +135,24 @@ Public Class KonfiguracjaTests
     End Sub
 
     <Fact>
+    Public Sub ZapisPrzyDzialajacymNasluchuNieGubiPodlaczonegoKolektora()
+        Skonfiguruj()
+        Dim Okno = Uruchom()
+        Try
+            Dim Konfig = OtworzKonfiguracje(Okno)
+            Kliknij(Konfig.ButZapisz)
+            Czekaj(Function() Konfig.IsDisposed)
+            ' a collector comes some time later; the listener that Save stopped has retried by then
+            Threading.Thread.Sleep(2000)
+            Podlacz(Okno, NowaPamiec())
+            Threading.Thread.Sleep(2500)
+            Assert.Equal("Kolektor testowy", Odczytaj(Okno, Function() Okno.LblNazwaKolektora.Text))
+        Finally
+            Zamknij()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub WskazanieFolderuPrzelacznikiIAnuluj()
         Dim KatalogEdi = Skonfiguruj("Auth", "Trust")
         Dim Inny = IO.Directory.CreateDirectory(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "etdruk-edi-test")).FullName
