@@ -1545,6 +1545,7 @@ Public Class FormWeWy
         SerwerTCP?.Stop()
         TimerSprwTle.Stop()
         IkonaTray.Icon = Nothing
+        IkonaTray.Visible = False   ' Mono leaves an icon that a tray shows, and then the process never ends
         Close()
     End Sub
 

@@ -154,6 +154,7 @@ Public Class KolektorTests
             Wykonaj(Okno, Sub() Okno.MenuZamknijAplikacje.PerformClick())
             Odpowiedz("Yes")
             Czekaj(Function() Okno.IsDisposed)
+            Assert.False(Okno.IkonaTray.Visible)
             ' the listener's thread has left the connection: it no longer counts its keep-alive
             Thread.Sleep(300)
             Dim Licznik = LiczTCPNoop
