@@ -52,6 +52,7 @@ Public Class FormWeWy
                 BlokujBut()
                 Exit Sub
             End If
+            PanelGora.Enabled = True    ' configured by now: the panel that an unconfigured start disabled
 
             KatalogEdi = Trim(OdczytParam("Konfiguracja", "Katalog EDI", "") & " ")
             If KatalogEdi.EndsWith("\") = False Then KatalogEdi &= "\"

@@ -126,7 +126,7 @@ Public Class KonfiguracjaTests
             Sprawdz(Okno, Sub()
                             Assert.Equal("Sklep", Okno.ComboMagazyn.Text)
                             Assert.Equal({"Napoje"}, Okno.CheckedListaGrup.CheckedItems.Cast(Of String))
-                            Assert.True(Okno.RadioTowZGrup.Checked)
+                            Assert.True(Okno.RadioTowZGrup.Checked And Okno.PanelGora.Enabled)
                         End Sub)
             Czekaj(Function() SerwerTCP IsNot Nothing)
         Finally
