@@ -82,7 +82,7 @@ Public Class FormWeWy
                 PoleCenaSprz = "CenaDet"
             End If
 
-            If OdczytParam("Konfiguracja", "Uruchom zminimalizowane", "Nie") = "Tak" Then PokazUkryjApp()
+            If OdczytParam("Konfiguracja", "Uruchom zminimalizowane", "Nie") = "Tak" Then BeginInvoke(New MethodInvoker(AddressOf PokazUkryjApp)) ' after Load: Mono hangs recreating a window that is being shown
             Dim Ksiaz As New Szyfrowanie
             Try
                 Haslo = Ksiaz.Decrypt(OdczytParam("Konfiguracja", "Pass", ""))

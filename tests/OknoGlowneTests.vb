@@ -31,6 +31,18 @@ Public Class OknoGlowneTests
     End Sub
 
     <Fact>
+    Public Sub StartZminimalizowanyChowaOknoIUruchamiaNasluch()
+        Skonfiguruj("Uruchom zminimalizowane", "Tak")
+        Dim Okno = Uruchom()
+        Try
+            Sprawdz(Okno, Sub() Assert.Equal({"Pokaż okno", "False"}, {Okno.MenuPokazUkryjOkno.Text, Okno.ShowInTaskbar.ToString}))
+            Czekaj(Function() SerwerTCP IsNot Nothing)
+        Finally
+            Zamknij()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub PanelPrzyciskowWysuwaSieIWraca()
         Skonfiguruj()
         Dim Okno = Uruchom()
