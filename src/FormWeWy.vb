@@ -1499,6 +1499,7 @@ Public Class FormWeWy
                     If DataDok <> Date.MinValue Then IO.File.SetCreationTime(Sciezka, DataDok) 'data utworzenia pliku = data dokumentu
                 Next
             Catch ex As Exception
+                Ok = False
                 MessageBox.Show("Wystąpił błąd podczas zapisu dokumentów na dysku", "Uwaga", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
         End If

@@ -62,6 +62,23 @@ Public Class OdbiorTests
     End Sub
 
     <Fact>
+    Public Sub BladZapisuNaDyskuZostawiaDokumentyWKolektorze()
+        Dim KatalogEdi = Skonfiguruj()
+        IO.Directory.CreateDirectory(IO.Path.Combine(KatalogEdi, "Doc_FA 9.txt"))    ' a folder where the file must go: writing it fails
+        Dim Okno = Uruchom()
+        Try
+            Dim Plik = ZDokumentami(Dok("FA", Numer:="9"))
+            Podlacz(Okno, Plik)
+            Kliknij(Okno.ButOdbierz)
+            Assert.Equal("Wystąpił błąd podczas zapisu dokumentów na dysku", Odpowiedz("OK"))
+            Assert.Contains("W odczytanych danych występują błędy", Odpowiedz("OK"))
+            Assert.Single(Kolektor.Wczytaj(Plik).Documents.Documents)
+        Finally
+            Zamknij()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub NazwyPlikowWgTypuDokumentuKopieICeny()
         Dim KatalogEdi = Skonfiguruj()
         Dim Okno = Uruchom()
