@@ -158,12 +158,12 @@ Module Module1
 
     Function NumA(Liczba As Decimal) As String
         Dim Ilosc As Integer = 0
-        NumA = Liczba.ToString("N" & Ilosc)
+        NumA = Liczba.ToString("F" & Ilosc)
         ' Adds decimal places until the formatted text converts back to the same value. For
-        ' example, 1.5 gives "2" with N0 and "1.5" with N1.
+        ' example, 1.5 gives "2" with F0 and "1.5" with F1.
         While Liczba <> NumA
             Ilosc += 1
-            NumA = Liczba.ToString("N" & Ilosc)
+            NumA = Liczba.ToString("F" & Ilosc)
         End While
         ' The decimal comma is turned into a dot.
         NumA = NumA.Replace(",", ".")
