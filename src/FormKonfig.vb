@@ -230,7 +230,7 @@ Public Class FormKonfig
             ' If the saved warehouse is not among the loaded names, the placeholder stays
             ' selected, and saving is refused until one is picked.
             Try
-                Me.ComboMagazyn.Text = OdczytParam("Konfiguracja", "Magazyn", "")
+                Me.ComboMagazyn.SelectedIndex = Math.Max(0, Me.ComboMagazyn.Items.IndexOf(OdczytParam("Konfiguracja", "Magazyn", "")))
             Catch ex As Exception
                 Me.ComboMagazyn.Text = "<<Wybierz>>"
             End Try
