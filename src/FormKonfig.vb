@@ -341,6 +341,7 @@ Public Class FormKonfig
             SQLConn.Open()
             If Me.ComboMagazyn.Text = "<<Wybierz>>" Then
                 MessageBox.Show("Wybierz Magazyn", "Uwaga", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                SQLConn.Close()
                 Exit Function
             End If
 
@@ -413,6 +414,7 @@ Public Class FormKonfig
             MojSQL &= " ) "
             SQLCmd.CommandText = MojSQL
             WynikZwrot = SQLCmd.ExecuteScalar()
+            SQLConn.Close()
 
         Catch ex As Exception
             Throw ex

@@ -402,6 +402,8 @@ Public Class FormWeWy
                 Czytniklocal = Polecenie.ExecuteReader()
                 If Czytniklocal.HasRows = False Then
                     MessageBox.Show("Brak danych do wysłania", "Informacja", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    Czytniklocal.Close()
+                    Polaczenie.Close()
                     Pozamykaj()
                     Exit Sub
                 End If
