@@ -398,8 +398,8 @@ Public Class FormKonfig
                 MojSQL &= " AND T.PoziomCen = 0 "
             End If
             ' The checked group names are joined with OR inside one subquery, with quotes doubled.
-            ' If the list has no items, the group filter is skipped entirely.
-            If Me.RadioTowZGrup.Checked And Me.CheckedListaGrup.Items.Count > 0 Then
+            ' If no group is checked, the group filter is skipped entirely.
+            If Me.RadioTowZGrup.Checked And Me.CheckedListaGrup.CheckedItems.Count > 0 Then
                 Dim MojaNazwa As Object
                 Dim TekstLet As String = " Nazwa = "
                 MojSQL &= " AND T.AsId IN ( SELECT AsId FROM Asort WHERE "

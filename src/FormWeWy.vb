@@ -310,7 +310,7 @@ Public Class FormWeWy
                 ElseIf JakieTow = JakieTowary.WgKonfiguracji AndAlso WysylajTylkoAktywne Then
                     Zapytanie &= " AND T.PoziomCen = 0 " & vbNewLine
                 End If
-                If RadioTowZGrup.Checked And CheckedListaGrup.Items.Count > 0 Then
+                If RadioTowZGrup.Checked And CheckedListaGrup.CheckedItems.Count > 0 Then
                     Dim Spr As String = " Nazwa = "
                     Zapytanie &= " AND T.AsId IN ( SELECT AsId FROM Asort WITH (NOLOCK) WHERE "
                     For Each It In CheckedListaGrup.CheckedItems
