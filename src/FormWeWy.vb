@@ -904,7 +904,7 @@ Public Class FormWeWy
             If fs.EndOfStream = False Then
                 Dim LineFirst As String = fs.ReadLine
                 If LblDataBazyDanychKolekt.Text.Length = 10 And LineFirst.Trim.Length >= 10 Then    'tylko data
-                    If LineFirst.Trim = LblDataBazyDanychKolekt.Text.Trim.Substring(0, 10) Then
+                    If LineFirst.Trim.Substring(0, 10) = LblDataBazyDanychKolekt.Text.Trim.Substring(0, 10) Then
                     Else
                         'data bazy się nie zgadza = różne bazy = plik stary -> odczytujemy bazę z kolektora
                         fs.Close()
