@@ -1312,7 +1312,7 @@ Public Class FormWeWy
                         End While
                         If ReadCount > 0 Then
                             For Idx As Integer = 1 To 7
-                                If ReadCount - Idx > 0 Then
+                                If ReadCount - Idx >= 0 Then
                                     If tr(ReadCount - Idx) = 3 Then
                                         Sukces = True
                                         Exit While
