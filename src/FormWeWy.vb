@@ -1000,7 +1000,7 @@ Public Class FormWeWy
                                 sukces = True
                                 MessageBox.Show(Dane.Data.ToString, "Błąd", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                                 Przerwij = True
-                                Exit While
+                                Exit Sub
                             End If
                         Else
                             RecvDane = ""
@@ -1103,7 +1103,7 @@ Public Class FormWeWy
                                 sukces = True
                                 MessageBox.Show(Dane.Data.ToString, "Błąd", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                                 Przerwij = True
-                                Exit While
+                                Exit Sub
                             End If
                         Else
                             RecvDane = ""

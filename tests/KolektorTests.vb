@@ -217,8 +217,7 @@ Public Class KolektorTests
             Assert.Equal("Clear database", Wlasny.Czytaj().Command)
             Wlasny.Odpowiedz(Encoding.UTF8.GetBytes("{""Response"":""Clear database"",""Data"":""Error: pamięć zablokowana""}"))
             Assert.Equal("Error: pamięć zablokowana", Uzytkownik.Odpowiedz("OK"))
-            Wlasny.Odpowiedz(Kolektor.Wykonaj(Wlasny.Czytaj(), Wlasny.Plik))
-            Uzytkownik.Odpowiedz("OK")
+            Assert.Throws(Of TimeoutException)(Function() Uzytkownik.Odpowiedz("OK", 5))   ' no "Kasowanie zakończone powodzeniem"
         Finally
             Zamknij()
         End Try
