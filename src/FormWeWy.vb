@@ -39,9 +39,11 @@ Public Class FormWeWy
             DSN = OdczytParam("Konfiguracja", "PolaczeniePCM", "")
             PolaczeniePCM = OdczytParam("Konfiguracja", "PolaczeniePCM", "")
             UserSQL = OdczytParam("Konfiguracja", "User", "")
-            If OdczytParam("Konfiguracja", "Auth", "") = "UserPass" Then UserPass = True
+            If OdczytParam("Konfiguracja", "Auth", "") = "UserPass" Then UserPass = True Else UserPass = False
             If OdczytParam("Konfiguracja", "Domyślny rodzaj transmisji", "Wszystkie towary") = "Wszystkie towary" Then
                 WysylajTylkoAktywne = False
+            Else
+                WysylajTylkoAktywne = True
             End If
 
             If SerwerSQL = "" Or BazaSQL = "" Or DSN = "" Or Driver = "" Then
@@ -67,10 +69,10 @@ Public Class FormWeWy
             If OdczytParam("Konfiguracja", "Kasuj bez pytania", "Tak") = "Tak" Then KasujBezPytania = True Else KasujBezPytania = False
             If OdczytParam("Konfiguracja", "Kody krótkie", "Nie") = "Tak" Then CheckKodyKrotkie.Checked = True Else CheckKodyKrotkie.Checked = False
             If OdczytParam("Konfiguracja", "Kody ważone", "Nie") = "Tak" Then CheckKodyWazone.Checked = True Else CheckKodyWazone.Checked = False
-            If OdczytParam("Konfiguracja", "Wyślij także usunięte", "Nie") = "Tak" Then WyslijUsuniete = True
+            If OdczytParam("Konfiguracja", "Wyślij także usunięte", "Nie") = "Tak" Then WyslijUsuniete = True Else WyslijUsuniete = False
             If OdczytParam("Konfiguracja", "Tow z wybranych grup", "Nie") = "Tak" Then RadioTowZGrup.Checked = True Else RadioTowWszyst.Checked = True
 
-            If OdczytParam("Konfiguracja", "Użyj niestandardowej nazwy towaru", "Nie") = "Tak" Then UzyjNazwyNiestandard = True
+            If OdczytParam("Konfiguracja", "Użyj niestandardowej nazwy towaru", "Nie") = "Tak" Then UzyjNazwyNiestandard = True Else UzyjNazwyNiestandard = False
             PoleNazwyNiestandard = OdczytParam("Konfiguracja", "Pole niestandardowej nazwy towaru", "").Replace("ó", "o").Replace(" ", "")
             If OdczytParam("Konfiguracja", "Cena sprzedaży", "").ToLower = "cena hurtowa" Then
                 PoleCenaSprz = "CenaHurt"

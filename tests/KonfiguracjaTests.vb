@@ -135,11 +135,12 @@ Public Class KonfiguracjaTests
     End Sub
 
     <Fact>
-    Public Sub ZapisPrzyDzialajacymNasluchuNieGubiPodlaczonegoKolektora()
-        Skonfiguruj()
+    Public Sub ZapisPrzyDzialajacymNasluchuNieGubiKolektoraAWysylanieBierzeNoweOpcje()
+        Skonfiguruj("Wyślij także usunięte", "Tak")
         Dim Okno = Uruchom()
         Try
             Dim Konfig = OtworzKonfiguracje(Okno)
+            Ustaw(Konfig, Sub() Konfig.CheckUsuniete.Checked = False)
             Kliknij(Konfig.ButZapisz)
             Czekaj(Function() Konfig.IsDisposed)
             ' a collector comes some time later; the listener that Save stopped has retried by then
@@ -147,6 +148,8 @@ Public Class KonfiguracjaTests
             Podlacz(Okno, NowaPamiec())
             Threading.Thread.Sleep(2500)
             Assert.Equal("Kolektor testowy", Odczytaj(Okno, Function() Okno.LblNazwaKolektora.Text))
+            Kliknij(Okno.ButWyslijWszystko)
+            Assert.Contains("Liczba towarów dodanych: 6" & vbNewLine, Odpowiedz("OK", 60))
         Finally
             Zamknij()
         End Try
