@@ -60,8 +60,7 @@ Module Module1
             key.SetValue(NazwaParam, WartoscParam)
 
         Catch ex As Exception
-            Dim tmp As Exception = ex
-            Throw tmp
+            Throw
         End Try
 
     End Sub
@@ -72,8 +71,7 @@ Module Module1
             key.SetValue(NazwaParam, WartoscParam)
 
         Catch ex As Exception
-            Dim tmp As Exception = ex
-            Throw tmp
+            Throw
         End Try
 
     End Sub
@@ -87,8 +85,7 @@ Module Module1
                 Return key.GetValue(NazwaParam, WartoscDomyslna)
             End If
         Catch ex As Exception
-            Dim tmp As Exception = ex
-            Throw tmp
+            Throw
         End Try
 
     End Function
@@ -111,8 +108,7 @@ Module Module1
                 Return key.GetValue(NazwaParam, WartoscDomyslna)
             End If
         Catch ex As Exception
-            Dim tmp As Exception = ex
-            Throw tmp
+            Throw
         End Try
 
     End Function
@@ -127,17 +123,16 @@ Module Module1
     End Sub
 
     Friend Sub OdczytajTylkoPoz(ByRef Formul As Form)
-        Dim TmpL = Formul.Left
-        Dim TmpT = Formul.Top
+        Dim PoprzedniLeft = Formul.Left
+        Dim PoprzedniTop = Formul.Top
         Try
             ' The stored string is converted to Integer. If the value is missing the current
             ' position is used, and a conversion failure restores it in the catch.
-            Formul.Left = OdczytParam("Ustawienia okien", Formul.Name, "Left", TmpL)
-            Formul.Top = OdczytParam("Ustawienia okien", Formul.Name, "Top", TmpT)
+            Formul.Left = OdczytParam("Ustawienia okien", Formul.Name, "Left", PoprzedniLeft)
+            Formul.Top = OdczytParam("Ustawienia okien", Formul.Name, "Top", PoprzedniTop)
         Catch ex As Exception
-            Dim tmp As Exception = ex
-            Formul.Left = TmpL
-            Formul.Top = TmpT
+            Formul.Left = PoprzedniLeft
+            Formul.Top = PoprzedniTop
         End Try
 
         ' Jeżeli okno poza ekranem główny
