@@ -80,8 +80,8 @@ Public Class KomunikacjaTCP
 						OdbierzDaneTCP(BuforTCP, DanePakietu, ZakonczOdbior, WatchDogOdbior)
 						If ZakonczOdbior Then
 							Try
-								Dim erctmp As EtDrukResponse = JsonSerializer.Deserialize(Of EtDrukResponse)(DanePakietu, JsonOptions)
-								DaneKolektora = JsonSerializer.Deserialize(Of EtDrukConnectedDivice)(erctmp.Data.ToString, JsonOptions)
+								Dim Odpowiedz As EtDrukResponse = JsonSerializer.Deserialize(Of EtDrukResponse)(DanePakietu, JsonOptions)
+								DaneKolektora = JsonSerializer.Deserialize(Of EtDrukConnectedDivice)(Odpowiedz.Data.ToString, JsonOptions)
 								PolaczenieNawiazane = True
 								Exit Do
 							Catch ex As Exception
