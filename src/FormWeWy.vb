@@ -421,21 +421,18 @@ Public Class FormWeWy
                 PierwszyWiersz = True
                 ZmienionoCosSenn = True
                 OdczythKoduDok = False
-                Dim IstniejeceniaDetaliczna As Boolean = False 'czy w danych jest cena detaliczna
-                Dim IstniejeceniaHurtowa As Boolean = False 'czy w danych jest cena hurtowa
-                Dim IstniejeKodObecnyStan As Boolean = False
-                Dim IstniejeKodNowyStan As Boolean = False
-                Dim IstniejeKodJednostka As Boolean = False
-                Dim IstniejeKodJednostkaSkad As Boolean = False
-                Dim IstniejeKodJednPrzelicz As Boolean = False
-                Dim IstniejeKodGrupa As Boolean = False
-                Dim IstniejeKodVAT As Boolean = False
-                Dim IstniejeKodObecnyIleWJednostce As Boolean = False
-                Dim IstniejekodStanVAT As Boolean = False
-                Dim IstniejeczasDezaktyw As Boolean = False
-                Dim IstniejePopCena As Boolean = False
-                Dim IstniejekodNumerSklepu As Boolean = False
-                Dim IstniejeKodProducent As Boolean = False
+                Dim IstniejeCenaDet As Boolean = False 'czy w danych jest cena detaliczna
+                Dim IstniejeCenaZak As Boolean = False 'czy w danych jest cena zakupu
+                Dim IstniejeStan As Boolean = False
+                Dim IstniejeJM As Boolean = False
+                Dim IstniejeJednostkaPrzelicz As Boolean = False
+                Dim IstniejeGrupa As Boolean = False
+                Dim IstniejeVAT As Boolean = False
+                Dim IstniejePrzelicznik As Boolean = False
+                Dim IstniejeCzasMod As Boolean = False
+                Dim IstniejeCKU As Boolean = False
+                Dim IstniejePLU As Boolean = False
+                Dim IstniejeProducent As Boolean = False
                 Dim IstniejeSymbol As Boolean = False
                 Dim IstniejeIndeks As Boolean = False
                 Dim IstniejeId As Boolean = False
@@ -444,21 +441,18 @@ Public Class FormWeWy
                     If PierwszyWiersz Then
                         PierwszyWiersz = False
                         For I = 0 To Czytniklocal.FieldCount - 1
-                            If Czytniklocal.GetName(I).ToLower = "cenadet" Then IstniejeceniaDetaliczna = True
-                            If Czytniklocal.GetName(I).ToLower = "cenazak" Then IstniejeceniaHurtowa = True
-                            If Czytniklocal.GetName(I).ToLower = "stan" Then IstniejekodStanVAT = True
-                            If Czytniklocal.GetName(I).ToLower = "stanmag" Then IstniejeKodObecnyStan = True
-                            If Czytniklocal.GetName(I).ToLower = "stan" Then IstniejeKodNowyStan = True
-                            If Czytniklocal.GetName(I).ToLower = "jednostka" Then IstniejeKodJednostka = True
-                            If Czytniklocal.GetName(I).ToLower = "jm" Then IstniejeKodJednostkaSkad = True
-                            If Czytniklocal.GetName(I).ToLower = "grupa" Then IstniejeKodGrupa = True
-                            If Czytniklocal.GetName(I).ToLower = "przelicznik" Then IstniejeKodObecnyIleWJednostce = True
-                            If Czytniklocal.GetName(I).ToLower = "jednostkaprzelicz" Then IstniejeKodJednPrzelicz = True
-                            If Czytniklocal.GetName(I).ToLower = "producent" Then IstniejeKodProducent = True
-                            If Czytniklocal.GetName(I).ToLower = "czasmod" Then IstniejeczasDezaktyw = True
-                            If Czytniklocal.GetName(I).ToLower = "cku" Then IstniejePopCena = True
-                            If Czytniklocal.GetName(I).ToLower = "plu" Then IstniejekodNumerSklepu = True
-                            If Czytniklocal.GetName(I).ToLower = "vat" Then IstniejeKodVAT = True
+                            If Czytniklocal.GetName(I).ToLower = "cenadet" Then IstniejeCenaDet = True
+                            If Czytniklocal.GetName(I).ToLower = "cenazak" Then IstniejeCenaZak = True
+                            If Czytniklocal.GetName(I).ToLower = "stan" Then IstniejeStan = True
+                            If Czytniklocal.GetName(I).ToLower = "jm" Then IstniejeJM = True
+                            If Czytniklocal.GetName(I).ToLower = "grupa" Then IstniejeGrupa = True
+                            If Czytniklocal.GetName(I).ToLower = "przelicznik" Then IstniejePrzelicznik = True
+                            If Czytniklocal.GetName(I).ToLower = "jednostkaprzelicz" Then IstniejeJednostkaPrzelicz = True
+                            If Czytniklocal.GetName(I).ToLower = "producent" Then IstniejeProducent = True
+                            If Czytniklocal.GetName(I).ToLower = "czasmod" Then IstniejeCzasMod = True
+                            If Czytniklocal.GetName(I).ToLower = "cku" Then IstniejeCKU = True
+                            If Czytniklocal.GetName(I).ToLower = "plu" Then IstniejePLU = True
+                            If Czytniklocal.GetName(I).ToLower = "vat" Then IstniejeVAT = True
                             If Czytniklocal.GetName(I).ToLower = "symbol" Then IstniejeSymbol = True
                             If Czytniklocal.GetName(I).ToLower = "indeks" Then IstniejeIndeks = True
                             If Czytniklocal.GetName(I).ToLower = "id" Then IstniejeId = True
@@ -468,18 +462,18 @@ Public Class FormWeWy
                     Dim dane = New EtDrukProduct
                     dane.code = Czytniklocal("Kod").ToString.Replace(vbCr, "").Replace(vbLf, "")
                     dane.name = Maz2Win(Czytniklocal("Nazwa"))
-                    If IstniejeceniaDetaliczna Then If Not Czytniklocal("CenaDet") Is DBNull.Value Then dane.selling_price = CDec(Czytniklocal("CenaDet"))
-                    If IstniejeceniaHurtowa Then If Not Czytniklocal("CenaZak") Is DBNull.Value Then dane.purchase_price = CDec(Czytniklocal("CenaZak"))
-                    If IstniejeKodNowyStan Then If Not Czytniklocal("Stan") Is DBNull.Value Then dane.stock = CDec(Czytniklocal("Stan"))
-                    If IstniejeKodGrupa Then If Not Czytniklocal("Grupa") Is DBNull.Value Then dane.group = Czytniklocal("Grupa")
-                    If IstniejeKodJednostkaSkad Then If Not Czytniklocal("JM") Is DBNull.Value Then dane.unit = Maz2Win(Czytniklocal("JM"))
-                    If IstniejeKodObecnyIleWJednostce Then If Not Czytniklocal("Przelicznik") Is DBNull.Value Then dane.conversion_factor = CDec(Czytniklocal("Przelicznik"))
-                    If IstniejeKodJednPrzelicz Then If Not Czytniklocal("JednostkaPrzelicz") Is DBNull.Value Then dane.conversion_unit = Maz2Win(Czytniklocal("JednostkaPrzelicz"))
-                    If IstniejeKodProducent Then If Not Czytniklocal("Producent") Is DBNull.Value Then dane.manufacturer = Maz2Win(Czytniklocal("Producent"))
-                    If IstniejePopCena Then If Not Czytniklocal("CKU") Is DBNull.Value Then dane.cku = Czytniklocal("CKU")
-                    If IstniejekodNumerSklepu Then If Not Czytniklocal("PLU") Is DBNull.Value Then dane.plu = Czytniklocal("PLU")
-                    If IstniejeKodVAT Then If Not Czytniklocal("VAT") Is DBNull.Value Then dane.vat_rate = Czytniklocal("VAT")
-                    If IstniejeczasDezaktyw Then
+                    If IstniejeCenaDet Then If Not Czytniklocal("CenaDet") Is DBNull.Value Then dane.selling_price = CDec(Czytniklocal("CenaDet"))
+                    If IstniejeCenaZak Then If Not Czytniklocal("CenaZak") Is DBNull.Value Then dane.purchase_price = CDec(Czytniklocal("CenaZak"))
+                    If IstniejeStan Then If Not Czytniklocal("Stan") Is DBNull.Value Then dane.stock = CDec(Czytniklocal("Stan"))
+                    If IstniejeGrupa Then If Not Czytniklocal("Grupa") Is DBNull.Value Then dane.group = Czytniklocal("Grupa")
+                    If IstniejeJM Then If Not Czytniklocal("JM") Is DBNull.Value Then dane.unit = Maz2Win(Czytniklocal("JM"))
+                    If IstniejePrzelicznik Then If Not Czytniklocal("Przelicznik") Is DBNull.Value Then dane.conversion_factor = CDec(Czytniklocal("Przelicznik"))
+                    If IstniejeJednostkaPrzelicz Then If Not Czytniklocal("JednostkaPrzelicz") Is DBNull.Value Then dane.conversion_unit = Maz2Win(Czytniklocal("JednostkaPrzelicz"))
+                    If IstniejeProducent Then If Not Czytniklocal("Producent") Is DBNull.Value Then dane.manufacturer = Maz2Win(Czytniklocal("Producent"))
+                    If IstniejeCKU Then If Not Czytniklocal("CKU") Is DBNull.Value Then dane.cku = Czytniklocal("CKU")
+                    If IstniejePLU Then If Not Czytniklocal("PLU") Is DBNull.Value Then dane.plu = Czytniklocal("PLU")
+                    If IstniejeVAT Then If Not Czytniklocal("VAT") Is DBNull.Value Then dane.vat_rate = Czytniklocal("VAT")
+                    If IstniejeCzasMod Then
                         If Not Czytniklocal("CzasMod") Is DBNull.Value Then
                             If Czytniklocal("CzasMod").GetType.ToString = "System.String" Then
                                 dane.last_store_update = Czytniklocal("CzasMod")
