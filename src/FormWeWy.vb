@@ -313,12 +313,12 @@ Public Class FormWeWy
                     Zapytanie &= " AND T.PoziomCen = 0 " & vbNewLine
                 End If
                 If RadioTowZGrup.Checked And CheckedListaGrup.CheckedItems.Count > 0 Then
-                    Dim Spr As String = " Nazwa = "
+                    Dim Lacznik As String = " Nazwa = "
                     Zapytanie &= " AND T.AsId IN ( SELECT AsId FROM Asort WITH (NOLOCK) WHERE "
                     For Each It In CheckedListaGrup.CheckedItems
-                        Zapytanie &= Spr & "?"
+                        Zapytanie &= Lacznik & "?"
                         Polecenie.Parameters.AddWithValue("@Grupa", It.ToString)
-                        Spr = " OR Nazwa = "
+                        Lacznik = " OR Nazwa = "
                     Next
                     Zapytanie &= " ) " & vbNewLine
                 End If
@@ -344,11 +344,11 @@ Public Class FormWeWy
                 Application.DoEvents()
                 Try
                     Dim Polaczenielocal As OdbcConnection = DajPolaczenie()
-                    Dim Polecencialocal As OdbcCommand = New OdbcCommand
-                    Polecencialocal.Connection = Polaczenielocal
-                    Polecencialocal.CommandTimeout = 5
-                    Polecencialocal.CommandText = "SELECT GETDATE() AS DataCzasSerwera"
-                    CzasSerwera = CDate(Polecencialocal.ExecuteScalar)
+                    Dim Polecenielocal As OdbcCommand = New OdbcCommand
+                    Polecenielocal.Connection = Polaczenielocal
+                    Polecenielocal.CommandTimeout = 5
+                    Polecenielocal.CommandText = "SELECT GETDATE() AS DataCzasSerwera"
+                    CzasSerwera = CDate(Polecenielocal.ExecuteScalar)
                     Polaczenielocal.Close()
                 Catch ex As Exception
                     CzasSerwera = Date.MinValue
@@ -417,10 +417,10 @@ Public Class FormWeWy
                 Dim LiczKomend As Integer = 0
 
                 Dim StareDane As DataRow = Nothing
-                Dim ZmienionoCosSenn, OdczythKoduDok, PierwszyWiersz As Boolean
+                Dim ZmienionoCos, WyslanoTowar, PierwszyWiersz As Boolean
                 PierwszyWiersz = True
-                ZmienionoCosSenn = True
-                OdczythKoduDok = False
+                ZmienionoCos = True
+                WyslanoTowar = False
                 Dim IstniejeCenaDet As Boolean = False 'czy w danych jest cena detaliczna
                 Dim IstniejeCenaZak As Boolean = False 'czy w danych jest cena zakupu
                 Dim IstniejeStan As Boolean = False
@@ -490,94 +490,94 @@ Public Class FormWeWy
                     If IstniejeIndeks Then If Not Czytniklocal("Indeks") Is DBNull.Value Then dane.index = Czytniklocal("Indeks")
                     If IstniejeId Then If Not Czytniklocal("Id") Is DBNull.Value Then dane.id = Czytniklocal("Id")
 
-                    ZmienionoCosSenn = True
+                    ZmienionoCos = True
                     StareDane = DaneDotychczasowe.Rows.Find(dane.code)
                     If StareDane Is Nothing Then
                         DaneDotychczasowe.Rows.Add(dane.code.ToString, dane.name.ToString, dane.selling_price, dane.purchase_price, dane.stock, If(dane.vat_rate Is Nothing, "", dane.vat_rate.ToString), If(dane.unit Is Nothing, "", dane.unit.ToString), If(dane.group Is Nothing, "", dane.group.ToString), If(dane.manufacturer Is Nothing, "", dane.manufacturer.ToString), If(dane.conversion_unit Is Nothing, "", dane.conversion_unit.ToString),
                                     dane.conversion_factor, If(dane.last_store_update Is Nothing, "", dane.last_store_update.ToString), If(dane.cku Is Nothing, "", dane.cku.ToString), If(dane.plu Is Nothing, "", dane.plu.ToString), If(dane.symbol Is Nothing, "", dane.symbol.ToString), If(dane.index Is Nothing, "", dane.index.ToString), If(dane.id Is Nothing, "", dane.id.ToString))
                     Else
-                        ZmienionoCosSenn = False
+                        ZmienionoCos = False
                         If StareDane("selling_price") <> dane.selling_price Then
                             DaneDotychczasowe.Rows(DaneDotychczasowe.Rows.IndexOf(StareDane))("selling_price") = dane.selling_price
-                            ZmienionoCosSenn = True
+                            ZmienionoCos = True
                         End If
                         If StareDane("name").ToString <> dane.name.ToString Then
                             DaneDotychczasowe.Rows(DaneDotychczasowe.Rows.IndexOf(StareDane))("name") = dane.name.ToString
-                            ZmienionoCosSenn = True
+                            ZmienionoCos = True
                         End If
                         If StareDane("vat_rate").ToString <> If(dane.vat_rate Is Nothing, "", dane.vat_rate.ToString) Then
                             DaneDotychczasowe.Rows(DaneDotychczasowe.Rows.IndexOf(StareDane))("vat_rate") = If(dane.vat_rate Is Nothing, "", dane.vat_rate.ToString)
-                            ZmienionoCosSenn = True
+                            ZmienionoCos = True
                         End If
                         If StareDane("unit").ToString <> If(dane.unit Is Nothing, "", dane.unit.ToString) Then
                             DaneDotychczasowe.Rows(DaneDotychczasowe.Rows.IndexOf(StareDane))("unit") = If(dane.unit Is Nothing, "", dane.unit.ToString)
-                            ZmienionoCosSenn = True
+                            ZmienionoCos = True
                         End If
                         If StareDane("group").ToString <> If(dane.group Is Nothing, "", dane.group.ToString) Then
                             DaneDotychczasowe.Rows(DaneDotychczasowe.Rows.IndexOf(StareDane))("group") = If(dane.group Is Nothing, "", dane.group.ToString)
-                            ZmienionoCosSenn = True
+                            ZmienionoCos = True
                         End If
                         If StareDane("manufacturer").ToString <> If(dane.manufacturer Is Nothing, "", dane.manufacturer.ToString) Then
                             DaneDotychczasowe.Rows(DaneDotychczasowe.Rows.IndexOf(StareDane))("manufacturer") = If(dane.manufacturer Is Nothing, "", dane.manufacturer.ToString)
-                            ZmienionoCosSenn = True
+                            ZmienionoCos = True
                         End If
                         If StareDane("conversion_unit").ToString <> If(dane.conversion_unit Is Nothing, "", dane.conversion_unit.ToString) Then
                             DaneDotychczasowe.Rows(DaneDotychczasowe.Rows.IndexOf(StareDane))("conversion_unit") = If(dane.conversion_unit Is Nothing, "", dane.conversion_unit.ToString)
-                            ZmienionoCosSenn = True
+                            ZmienionoCos = True
                         End If
                         If StareDane("conversion_factor") <> dane.conversion_factor Then
                             DaneDotychczasowe.Rows(DaneDotychczasowe.Rows.IndexOf(StareDane))("conversion_factor") = dane.conversion_factor
-                            ZmienionoCosSenn = True
+                            ZmienionoCos = True
                         End If
                         If StareDane("cku").ToString <> If(dane.cku Is Nothing, "", dane.cku.ToString) Then
                             DaneDotychczasowe.Rows(DaneDotychczasowe.Rows.IndexOf(StareDane))("cku") = If(dane.cku Is Nothing, "", dane.cku.ToString)
-                            ZmienionoCosSenn = True
+                            ZmienionoCos = True
                         End If
                         If StareDane("plu").ToString <> If(dane.plu Is Nothing, "", dane.plu.ToString) Then
                             DaneDotychczasowe.Rows(DaneDotychczasowe.Rows.IndexOf(StareDane))("plu") = If(dane.plu Is Nothing, "", dane.plu.ToString)
-                            ZmienionoCosSenn = True
+                            ZmienionoCos = True
                         End If
                         If StareDane("symbol").ToString <> If(dane.symbol Is Nothing, "", dane.symbol.ToString) Then
                             DaneDotychczasowe.Rows(DaneDotychczasowe.Rows.IndexOf(StareDane))("symbol") = If(dane.symbol Is Nothing, "", dane.symbol.ToString)
-                            ZmienionoCosSenn = True
+                            ZmienionoCos = True
                         End If
                         If StareDane("index").ToString <> If(dane.index Is Nothing, "", dane.index.ToString) Then
                             DaneDotychczasowe.Rows(DaneDotychczasowe.Rows.IndexOf(StareDane))("index") = If(dane.index Is Nothing, "", dane.index.ToString)
-                            ZmienionoCosSenn = True
+                            ZmienionoCos = True
                         End If
                         If StareDane("id").ToString <> If(dane.id Is Nothing, "", dane.id.ToString) Then
                             DaneDotychczasowe.Rows(DaneDotychczasowe.Rows.IndexOf(StareDane))("id") = If(dane.id Is Nothing, "", dane.id.ToString)
-                            ZmienionoCosSenn = True
+                            ZmienionoCos = True
                         End If
 
-                        If ZmienionoCosSenn = False AndAlso (RadioSyncZmianyPozaStanem.Checked Or RadioSyncWszystZmiany.Checked) AndAlso StareDane("purchase_price") <> dane.purchase_price Then
+                        If ZmienionoCos = False AndAlso (RadioSyncZmianyPozaStanem.Checked Or RadioSyncWszystZmiany.Checked) AndAlso StareDane("purchase_price") <> dane.purchase_price Then
                             DaneDotychczasowe.Rows(DaneDotychczasowe.Rows.IndexOf(StareDane))("purchase_price") = dane.purchase_price
-                            ZmienionoCosSenn = True
+                            ZmienionoCos = True
                         End If
-                        If ZmienionoCosSenn = False AndAlso RadioSyncWszystZmiany.Checked Then
+                        If ZmienionoCos = False AndAlso RadioSyncWszystZmiany.Checked Then
                             If StareDane("stock") <> dane.stock Then
                                 DaneDotychczasowe.Rows(DaneDotychczasowe.Rows.IndexOf(StareDane))("stock") = dane.stock
-                                ZmienionoCosSenn = True
+                                ZmienionoCos = True
                             End If
                             If StareDane("last_store_update").ToString <> If(dane.last_store_update Is Nothing, "", dane.last_store_update.ToString) Then
                                 DaneDotychczasowe.Rows(DaneDotychczasowe.Rows.IndexOf(StareDane))("last_store_update") = If(dane.last_store_update Is Nothing, "", dane.last_store_update.ToString)
-                                ZmienionoCosSenn = True
+                                ZmienionoCos = True
                             End If
                         End If
                     End If
-                    If ZmienionoCosSenn Then
+                    If ZmienionoCos Then
                         Dim EtDrukCmd As New EtDrukCommand
                         EtDrukCmd.Command = "Product"
                         EtDrukCmd.Data = dane
                         Dim tKomenda = JsonSerializer.Serialize(EtDrukCmd, EtDrukCmd.GetType(), JsonOptions)
                         Dim tKomendaBajty As Byte() = Encoding.UTF8.GetBytes(tKomenda)
                         Dim tRecvDane = ""
-                        Dim tr(512) As Byte
+                        Dim DaneWe(512) As Byte
                         Dim DaneOdebrano As Boolean = False
                         Dim OtrzymanoPozPojedyncza As Boolean = False
                         Dim OdebrIter As Integer = 0
                         While LiczKomend > 0 And OdebrIter < 400 And Przerwij = False
-                            OdbierzDaneTCP(tr, tRecvDane, OtrzymanoPozPojedyncza, OdebrIter)
+                            OdbierzDaneTCP(DaneWe, tRecvDane, OtrzymanoPozPojedyncza, OdebrIter)
                             If OtrzymanoPozPojedyncza Then 'odebrano dane- może być
                                 Try
                                     Dim Odpowiedz As EtDrukResponse = JsonSerializer.Deserialize(Of EtDrukResponse)(tRecvDane, JsonOptions)
@@ -619,7 +619,7 @@ Public Class FormWeWy
                         End If
                         StrumienTCP.Write(tKomendaBajty, 0, tKomendaBajty.Length)
                         LiczTCPNoop = 0
-                        OdczythKoduDok = True
+                        WyslanoTowar = True
                         LiczKomend += 1
                     End If
                     LiczTow += 1
@@ -629,14 +629,14 @@ Public Class FormWeWy
                     Application.DoEvents()
                 End While
 
-                If OdczythKoduDok Then
+                If WyslanoTowar Then
                     Dim OdebrIter As Integer = 0
-                    Dim tr(512) As Byte
+                    Dim DaneWe(512) As Byte
                     Dim tRecvDane = ""
                     Dim DaneOdebrano As Boolean = False
                     Dim OtrzymanoPozPojedyncza As Boolean = False
                     While LiczKomend > 0 And OdebrIter < 400 And Przerwij = False
-                        OdbierzDaneTCP(tr, tRecvDane, OtrzymanoPozPojedyncza, OdebrIter)
+                        OdbierzDaneTCP(DaneWe, tRecvDane, OtrzymanoPozPojedyncza, OdebrIter)
                         If OtrzymanoPozPojedyncza Then 'odebrano dane- może być
                             Try
                                 Dim Dane As EtDrukResponse = JsonSerializer.Deserialize(Of EtDrukResponse)(tRecvDane, JsonOptions)
@@ -693,13 +693,13 @@ Public Class FormWeWy
                         StrumienTCP.Write(tKomendaBajty, 0, tKomendaBajty.Length)
                         LiczTCPNoop = 0
 
-                        Dim tr(512) As Byte
+                        Dim DaneWe(512) As Byte
                         Dim tRecvDane = ""
                         Dim DaneOdebrano As Boolean = False
                         Dim OtrzymanoPozPojedyncza As Boolean = False
                         Dim OdebrIter As Integer = 0
                         While OdebrIter < 400
-                            OdbierzDaneTCP(tr, tRecvDane, OtrzymanoPozPojedyncza, OdebrIter)
+                            OdbierzDaneTCP(DaneWe, tRecvDane, OtrzymanoPozPojedyncza, OdebrIter)
                             If OtrzymanoPozPojedyncza Then 'odebrano dane- może być
                                 Try
                                     Dim Dane As EtDrukResponse = JsonSerializer.Deserialize(Of EtDrukResponse)(tRecvDane, JsonOptions)
@@ -761,7 +761,7 @@ Public Class FormWeWy
             Dim StringCmdOdb As New EtDrukCommand
             StringCmdOdb.Command = "Send"
             StringCmdOdb.Data = "ProductStream"
-            Dim tr(512) As Byte
+            Dim DaneWe(512) As Byte
             Dim buffer(4096) As Byte
             Dim buffer2(4096) As Byte
             Dim start As Integer = 0
@@ -780,8 +780,8 @@ Public Class FormWeWy
                 While StrumienTCP.DataAvailable
                     If LiczTCPNoop > 0 Then LiczTCPNoop = 0
                     If LiczWJednymOdcinku > 0 Then LiczWJednymOdcinku = 0
-                    LacznaDlugOdcinka = StrumienTCP.Read(tr, 0, tr.Length)
-                    tr.ToArray.CopyTo(buffer, dataLength)
+                    LacznaDlugOdcinka = StrumienTCP.Read(DaneWe, 0, DaneWe.Length)
+                    DaneWe.CopyTo(buffer, dataLength)
                     dataLength += LacznaDlugOdcinka
 
                     koniec = buffer.AsSpan(start, dataLength - start).IndexOf(3)
@@ -979,12 +979,12 @@ Public Class FormWeWy
             LiczTCPNoop = 0
 
             Dim RecvDane = ""
-            Dim tr(512) As Byte
+            Dim DaneWe(512) As Byte
             Dim sukces As Boolean = False
             Dim DaneOdebrano As Boolean = False
             Dim OdebrIter As Integer = 0
             While OdebrIter < 400
-                OdbierzDaneTCP(tr, RecvDane, DaneOdebrano, OdebrIter)
+                OdbierzDaneTCP(DaneWe, RecvDane, DaneOdebrano, OdebrIter)
                 If DaneOdebrano Then
                     Try
                         Dim Dane As EtDrukResponse = JsonSerializer.Deserialize(Of EtDrukResponse)(RecvDane, JsonOptions)
@@ -1025,7 +1025,7 @@ Public Class FormWeWy
                 DaneOdebrano = False
                 OdebrIter = 0
                 While OdebrIter < 400
-                    OdbierzDaneTCP(tr, RecvDane, DaneOdebrano, OdebrIter)
+                    OdbierzDaneTCP(DaneWe, RecvDane, DaneOdebrano, OdebrIter)
                     If DaneOdebrano Then
                         Try
                             Dim Dane As EtDrukResponse = JsonSerializer.Deserialize(Of EtDrukResponse)(RecvDane, JsonOptions)
@@ -1082,12 +1082,12 @@ Public Class FormWeWy
             LiczTCPNoop = 0
 
             Dim RecvDane = ""
-            Dim tr(512) As Byte
+            Dim DaneWe(512) As Byte
             Dim sukces As Boolean = False
             Dim DaneOdebrano As Boolean = False
             Dim OdebrIter As Integer = 0
             While OdebrIter < 400
-                OdbierzDaneTCP(tr, RecvDane, DaneOdebrano, OdebrIter)
+                OdbierzDaneTCP(DaneWe, RecvDane, DaneOdebrano, OdebrIter)
                 If DaneOdebrano Then
                     Try
                         Dim Dane As EtDrukResponse = JsonSerializer.Deserialize(Of EtDrukResponse)(RecvDane, JsonOptions)
@@ -1228,13 +1228,13 @@ Public Class FormWeWy
             LiczTCPNoop = 0
 
             Dim RecvDane = ""
-            Dim tr(512) As Byte
+            Dim DaneWe(512) As Byte
             Dim Sukces As Boolean = False
             Dim DaneOdebrano As Boolean = False
             Dim OdebrIter As Integer = 0
 
             While OdebrIter < 400
-                OdbierzDaneTCP(tr, RecvDane, DaneOdebrano, OdebrIter)
+                OdbierzDaneTCP(DaneWe, RecvDane, DaneOdebrano, OdebrIter)
                 If DaneOdebrano Then
                     Try
                         Dim EtDrq As EtDrukResponse = JsonSerializer.Deserialize(Of EtDrukResponse)(RecvDane, JsonOptions)
@@ -1295,7 +1295,7 @@ Public Class FormWeWy
                     LiczTCPNoop = 0
 
                     Dim sb As New Text.StringBuilder
-                    Dim tr(512) As Byte
+                    Dim DaneWe(512) As Byte
                     Dim Sukces As Boolean = False
                     Dim OdebrIter As Integer = 0
                     Dim ReadCount As Integer = 0
@@ -1303,13 +1303,13 @@ Public Class FormWeWy
                         ReadCount = 0
                         While StrumienTCP.DataAvailable
                             LiczTCPNoop = 0
-                            ReadCount = StrumienTCP.Read(tr, 0, tr.Length)
-                            sb.Append(Encoding.UTF8.GetString(tr, 0, ReadCount))
+                            ReadCount = StrumienTCP.Read(DaneWe, 0, DaneWe.Length)
+                            sb.Append(Encoding.UTF8.GetString(DaneWe, 0, ReadCount))
                         End While
                         If ReadCount > 0 Then
                             For Idx As Integer = 1 To 7
                                 If ReadCount - Idx >= 0 Then
-                                    If tr(ReadCount - Idx) = 3 Then
+                                    If DaneWe(ReadCount - Idx) = 3 Then
                                         Sukces = True
                                         Exit While
                                     End If
