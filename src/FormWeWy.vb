@@ -85,16 +85,16 @@ Public Class FormWeWy
             End If
 
             If OdczytParam("Konfiguracja", "Uruchom zminimalizowane", "Nie") = "Tak" Then BeginInvoke(New MethodInvoker(AddressOf PokazUkryjApp)) ' after Load: Mono hangs recreating a window that is being shown
-            Dim Ksiaz As New Szyfrowanie
+            Dim Szyfruj As New Szyfrowanie
             Try
-                Haslo = Ksiaz.Decrypt(OdczytParam("Konfiguracja", "Pass", ""))
+                Haslo = Szyfruj.Decrypt(OdczytParam("Konfiguracja", "Pass", ""))
             Catch ex As Exception
                 Haslo = ""
             End Try
 
             Dim KomunikacjaTCP As New KomunikacjaTCP()
-            Dim thReadKomunik As Threading.Thread = New Threading.Thread(AddressOf KomunikacjaTCP.Start)
-            If SerwerTCP Is Nothing Then thReadKomunik.Start() ' after Save the running listener, stopped there, starts again with the new settings
+            Dim WatekKomunikacji As Threading.Thread = New Threading.Thread(AddressOf KomunikacjaTCP.Start)
+            If SerwerTCP Is Nothing Then WatekKomunikacji.Start() ' after Save the running listener, stopped there, starts again with the new settings
             TimerSprwTle.Start()
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show("Wystąpił błąd podczas odczytu konfiguracji" & vbNewLine & "(" & ex.Message & ")", "Uwaga", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -754,13 +754,13 @@ Public Class FormWeWy
                 ProgressBar1.Style = ProgressBarStyle.Blocks
             End If
 
-            Dim LiczWJednymOdcinku As Integer = 0
+            Dim LiczCzekaj As Integer = 0
             Dim LacznaDlugOdcinka As Integer = 0
             Dim OdebranoPoczatek As Boolean = False
             Dim PrzerwijOdbior As Boolean = False
-            Dim StringCmdOdb As New EtDrukCommand
-            StringCmdOdb.Command = "Send"
-            StringCmdOdb.Data = "ProductStream"
+            Dim EtDrukKomenda As New EtDrukCommand
+            EtDrukKomenda.Command = "Send"
+            EtDrukKomenda.Data = "ProductStream"
             Dim DaneWe(512) As Byte
             Dim buffer(4096) As Byte
             Dim buffer2(4096) As Byte
@@ -771,15 +771,15 @@ Public Class FormWeWy
 
             If StrumienTCP.DataAvailable Then StrumienTCP.Read(buffer, 0, buffer.Length) 'odczyt pustego bufora (muszą być zera po przerywaniu transmisji)
 
-            Dim tKomenda = JsonSerializer.Serialize(StringCmdOdb, StringCmdOdb.GetType(), JsonOptions)
+            Dim tKomenda = JsonSerializer.Serialize(EtDrukKomenda, EtDrukKomenda.GetType(), JsonOptions)
             Dim tKomendaBajty As Byte() = Encoding.UTF8.GetBytes(tKomenda)
             StrumienTCP.Write(tKomendaBajty, 0, tKomendaBajty.Length)
             LiczTCPNoop = 0
-            While LiczWJednymOdcinku < 400 And PrzerwijOdbior = False
+            While LiczCzekaj < 400 And PrzerwijOdbior = False
                 LacznaDlugOdcinka = 0
                 While StrumienTCP.DataAvailable
                     If LiczTCPNoop > 0 Then LiczTCPNoop = 0
-                    If LiczWJednymOdcinku > 0 Then LiczWJednymOdcinku = 0
+                    If LiczCzekaj > 0 Then LiczCzekaj = 0
                     LacznaDlugOdcinka = StrumienTCP.Read(DaneWe, 0, DaneWe.Length)
                     DaneWe.CopyTo(buffer, dataLength)
                     dataLength += LacznaDlugOdcinka
@@ -794,9 +794,9 @@ Public Class FormWeWy
                                     PrzerwijOdbior = True
                                 Else
                                     Try
-                                        Dim ProduktTxt = JsonSerializer.Deserialize(Of EtDrukProduct)(Odebr.Data.ToString, JsonOptions)
-                                        TabelaKopiiBazy.Rows.Add(ProduktTxt.code.ToString, ProduktTxt.name.ToString, ProduktTxt.selling_price, ProduktTxt.purchase_price, ProduktTxt.stock, If(ProduktTxt.vat_rate Is Nothing, "", ProduktTxt.vat_rate.ToString), If(ProduktTxt.unit Is Nothing, "", ProduktTxt.unit.ToString), If(ProduktTxt.group Is Nothing, "", ProduktTxt.group.ToString), If(ProduktTxt.manufacturer Is Nothing, "", ProduktTxt.manufacturer.ToString),
-                        If(ProduktTxt.conversion_unit Is Nothing, "", ProduktTxt.conversion_unit.ToString), ProduktTxt.conversion_factor, If(ProduktTxt.last_store_update Is Nothing, "", ProduktTxt.last_store_update.ToString), If(ProduktTxt.cku Is Nothing, "", ProduktTxt.cku.ToString), If(ProduktTxt.plu Is Nothing, "", ProduktTxt.plu.ToString), If(ProduktTxt.symbol Is Nothing, "", ProduktTxt.symbol.ToString), If(ProduktTxt.index Is Nothing, "", ProduktTxt.index.ToString), If(ProduktTxt.id Is Nothing, "", ProduktTxt.id.ToString))
+                                        Dim Produkt = JsonSerializer.Deserialize(Of EtDrukProduct)(Odebr.Data.ToString, JsonOptions)
+                                        TabelaKopiiBazy.Rows.Add(Produkt.code.ToString, Produkt.name.ToString, Produkt.selling_price, Produkt.purchase_price, Produkt.stock, If(Produkt.vat_rate Is Nothing, "", Produkt.vat_rate.ToString), If(Produkt.unit Is Nothing, "", Produkt.unit.ToString), If(Produkt.group Is Nothing, "", Produkt.group.ToString), If(Produkt.manufacturer Is Nothing, "", Produkt.manufacturer.ToString),
+                        If(Produkt.conversion_unit Is Nothing, "", Produkt.conversion_unit.ToString), Produkt.conversion_factor, If(Produkt.last_store_update Is Nothing, "", Produkt.last_store_update.ToString), If(Produkt.cku Is Nothing, "", Produkt.cku.ToString), If(Produkt.plu Is Nothing, "", Produkt.plu.ToString), If(Produkt.symbol Is Nothing, "", Produkt.symbol.ToString), If(Produkt.index Is Nothing, "", Produkt.index.ToString), If(Produkt.id Is Nothing, "", Produkt.id.ToString))
 
                                         If IleWierszy > 0 Then
                                             If IleOdebrano Mod 10 = 0 Then
@@ -827,9 +827,9 @@ Public Class FormWeWy
                     start = 0
                 End While
                 Thread.Sleep(5)
-                LiczWJednymOdcinku += 1
+                LiczCzekaj += 1
             End While
-            If LiczWJednymOdcinku >= 400 Then MessageBox.Show("Kolektor przestał odpowiadać.", "Błąd", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            If LiczCzekaj >= 400 Then MessageBox.Show("Kolektor przestał odpowiadać.", "Błąd", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         Catch ex As Exception
             RozlaczKolektor = True
             MessageBox.Show("Błąd komunikacji z kolektorem" & vbNewLine & "Połączenie zostało zakończone" & vbNewLine & ex.Message, "Błąd", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -850,8 +850,8 @@ Public Class FormWeWy
             ProgressBar1.Maximum = IleLacznie
             ProgressBar1.Style = ProgressBarStyle.Blocks
 
-            Dim datatowr As Byte() = Encoding.UTF8.GetBytes(DataBazy.ToString("yyyy-MM-dd HH:mm:ss") & vbNewLine)
-            fs.Write(datatowr, 0, datatowr.Length)
+            Dim DataBajty As Byte() = Encoding.UTF8.GetBytes(DataBazy.ToString("yyyy-MM-dd HH:mm:ss") & vbNewLine)
+            fs.Write(DataBajty, 0, DataBajty.Length)
             For Each wiersz As DataRow In TabelaKopiiBazy.Rows
                 Dim lin As New Text.StringBuilder
                 Dim Pocz As Boolean = False
@@ -862,8 +862,8 @@ Public Class FormWeWy
                         lin.Append(item.ToString)
                     End If
                 Next
-                Dim towr As Byte() = Encoding.UTF8.GetBytes(lin.ToString & vbNewLine)
-                fs.Write(towr, 0, towr.Length)
+                Dim WierszBajty As Byte() = Encoding.UTF8.GetBytes(lin.ToString & vbNewLine)
+                fs.Write(WierszBajty, 0, WierszBajty.Length)
 
                 LiczWierszy += 1
                 If LiczWierszy Mod 10 = 0 Then
@@ -1143,13 +1143,13 @@ Public Class FormWeWy
     End Sub
 
     Private Sub DodajPozycjeEdi(TrescLini As String, ByRef PozycjeEdi As ArrayList, ByRef ZaDlugieKody As System.Text.StringBuilder)
-        Dim LT() = TrescLini.Split("}")
+        Dim Pola() = TrescLini.Split("}")
         Dim Kod As String = ""
         Dim Ilosc As String = ""
-        For Each Pole As String In LT
-            Dim PT() = Pole.Split("{")
-            If PT(0).ToLower = "kod" Then Kod = PT(1)
-            If PT(0).ToLower = "ilosc" Then Ilosc = PT(1)
+        For Each Pole As String In Pola
+            Dim NazwaIWartosc() = Pole.Split("{")
+            If NazwaIWartosc(0).ToLower = "kod" Then Kod = NazwaIWartosc(1)
+            If NazwaIWartosc(0).ToLower = "ilosc" Then Ilosc = NazwaIWartosc(1)
             If Kod <> "" AndAlso Ilosc <> "" Then 'dopuszczamy niezależną kolejność kodu i ilości
                 If Kod.Length > 13 Then 'kody dłuższe niż 13 EAN na kolektorze nie występują i nie powinny wystąpić w pliku EDI
                     ZaDlugieKody.AppendLine(Kod & ", ilość: " & Ilosc)
@@ -1195,18 +1195,18 @@ Public Class FormWeWy
         Dim Linie = Tresc.Split(vbNewLine)
         Try
             Dim PrzyNum As Integer = 0
-            Dim Rozdzyieleniki() As Char = {":"c}
+            Dim Separatory() As Char = {":"c}
             For Each L As String In Linie
                 If L = "OK-SEND-TRA-EX3" Then 'ignorujemy
                 ElseIf L = "" Then 'ignorujemy
                 Else
-                    Dim PozSłupki() = L.Split(Rozdzyieleniki, 2)
+                    Dim Pola() = L.Split(Separatory, 2)
                     PrzyNum += 1
-                    If PrzyNum <> CInt(PozSłupki(0)) Then
+                    If PrzyNum <> CInt(Pola(0)) Then
                         Ok = False
                         Exit For
                     End If
-                    Dim NumDok As Integer = CInt(PozSłupki(1).Substring(0, 3))
+                    Dim NumDok As Integer = CInt(Pola(1).Substring(0, 3))
                     ListaUzywNrEDI.Add(NumDok)
                 End If
             Next
@@ -1237,9 +1237,9 @@ Public Class FormWeWy
                 OdbierzDaneTCP(DaneWe, RecvDane, DaneOdebrano, OdebrIter)
                 If DaneOdebrano Then
                     Try
-                        Dim EtDrq As EtDrukResponse = JsonSerializer.Deserialize(Of EtDrukResponse)(RecvDane, JsonOptions)
-                        DaneKolektora = JsonSerializer.Deserialize(Of EtDrukConnectedDivice)(EtDrq.Data.ToString, JsonOptions)
-                        AktualizujWyswietlDaneKolaktora()
+                        Dim Odpowiedz As EtDrukResponse = JsonSerializer.Deserialize(Of EtDrukResponse)(RecvDane, JsonOptions)
+                        DaneKolektora = JsonSerializer.Deserialize(Of EtDrukConnectedDivice)(Odpowiedz.Data.ToString, JsonOptions)
+                        AktualizujWyswietlDaneKolektora()
                         Sukces = True
                         Ok = True
                         Exit While
@@ -1363,7 +1363,7 @@ Public Class FormWeWy
         End If
     End Sub
 
-    Private Sub TestowyDokumemt()
+    Private Sub TestowyDokument()
         Dim PozycjaProdukt1 As New EtDrukDocumentItem
         PozycjaProdukt1.Code = "5900541001069"
         PozycjaProdukt1.Quantity = 6
@@ -1475,21 +1475,21 @@ Public Class FormWeWy
                             fs = IO.File.Open(Sciezka, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.Read)
                     End Select
 
-                    Dim ZaIstniejePrzecOdrebne As Boolean = False
+                    Dim IstniejeCena As Boolean = False
                     For Each DokItem As EtDrukDocumentItem In Dok.Items
                         If DokItem.Price IsNot Nothing Then
-                            ZaIstniejePrzecOdrebne = True
+                            IstniejeCena = True
                             Exit For
                         End If
                     Next
                     For Each DokItem As EtDrukDocumentItem In Dok.Items
-                        If ZaIstniejePrzecOdrebne Then
-                            Dim spr As Byte() = Encoding.Default.GetBytes("Linia:Kod{" & DokItem.Code & "}Ilosc{" & DokItem.Quantity.ToString.Replace(",", ".") & "}Cena{" & DokItem.Price.ToString.Replace(",", ".") & "}" & vbNewLine)
-                            fs.Write(spr, 0, spr.Length)
+                        If IstniejeCena Then
+                            Dim LiniaBajty As Byte() = Encoding.Default.GetBytes("Linia:Kod{" & DokItem.Code & "}Ilosc{" & DokItem.Quantity.ToString.Replace(",", ".") & "}Cena{" & DokItem.Price.ToString.Replace(",", ".") & "}" & vbNewLine)
+                            fs.Write(LiniaBajty, 0, LiniaBajty.Length)
                         Else
                             If Not MaOsobneCeny Then
-                                Dim spr As Byte() = Encoding.Default.GetBytes("Linia:Kod{" & DokItem.Code & "}Ilosc{" & DokItem.Quantity.ToString.Replace(",", ".") & "}" & vbNewLine)
-                                fs.Write(spr, 0, spr.Length)
+                                Dim LiniaBajty As Byte() = Encoding.Default.GetBytes("Linia:Kod{" & DokItem.Code & "}Ilosc{" & DokItem.Quantity.ToString.Replace(",", ".") & "}" & vbNewLine)
+                                fs.Write(LiniaBajty, 0, LiniaBajty.Length)
                             End If
                         End If
                     Next
@@ -1511,16 +1511,16 @@ Public Class FormWeWy
 
     Private Sub SprawdzNazwePliku(ByRef NazwaPliku As String)
         If IO.File.Exists(NazwaPliku) Then
-            Dim Numer As String = 1
+            Dim Numer As Integer = 1
             Dim Rozszerzenie As String = IO.Path.GetExtension(NazwaPliku)
-            Dim NazwaBez As String = IO.Path.GetFileNameWithoutExtension(NazwaPliku)
+            Dim NazwaBezRozszerzenia As String = IO.Path.GetFileNameWithoutExtension(NazwaPliku)
             Dim Katalog As String = IO.Path.GetDirectoryName(NazwaPliku)
-            Dim NowaSzukaNazwa As String = Katalog & "\" & NazwaBez & " - kopia " & Numer & Rozszerzenie
-            While IO.File.Exists(NowaSzukaNazwa)
+            Dim NowaNazwa As String = Katalog & "\" & NazwaBezRozszerzenia & " - kopia " & Numer & Rozszerzenie
+            While IO.File.Exists(NowaNazwa)
                 Numer += 1
-                NowaSzukaNazwa = Katalog & "\" & NazwaBez & " - kopia " & Numer & Rozszerzenie
+                NowaNazwa = Katalog & "\" & NazwaBezRozszerzenia & " - kopia " & Numer & Rozszerzenie
             End While
-            NazwaPliku = NowaSzukaNazwa
+            NazwaPliku = NowaNazwa
         End If
     End Sub
 
@@ -1592,7 +1592,7 @@ Public Class FormWeWy
         End If
         If Not DaneKolektora Is Nothing Then
             If LblWersjaProgramu.Text = "---" Then
-                AktualizujWyswietlDaneKolaktora()
+                AktualizujWyswietlDaneKolektora()
                 ButRozlaczKolektor.Visible = True
                 PanelPrzyciski.Enabled = True
                 PanelWew.Enabled = True
@@ -1601,16 +1601,16 @@ Public Class FormWeWy
                     Wyslij(TypTransmisji.Zmiany, JakieTowary.WgKonfiguracji)
                 End If
 
-                Dim NazwaKolLub As String = "Numer: " & DaneKolektora.SerialNumber
-                If Not DaneKolektora.FriendlyName Is Nothing AndAlso DaneKolektora.FriendlyName.ToString <> "" Then NazwaKolLub = "Nazwa: " & DaneKolektora.FriendlyName
+                Dim NazwaLubNumer As String = "Numer: " & DaneKolektora.SerialNumber
+                If Not DaneKolektora.FriendlyName Is Nothing AndAlso DaneKolektora.FriendlyName.ToString <> "" Then NazwaLubNumer = "Nazwa: " & DaneKolektora.FriendlyName
                 If OdczytParam("Konfiguracja", "Pokaż okno komunikacji", "Tak") = "Tak" Then
                     If MenuPokazUkryjOkno.Text = "Ukryj okno" Then
-                        IkonaTray.ShowBalloonTip(5, "Kolektor Połączony", NazwaKolLub & vbNewLine & "Baza: " & DaneKolektora.DataBaseDate, ToolTipIcon.Info)
+                        IkonaTray.ShowBalloonTip(5, "Kolektor Połączony", NazwaLubNumer & vbNewLine & "Baza: " & DaneKolektora.DataBaseDate, ToolTipIcon.Info)
                     Else 'jeśli tryb minimalizowany, to wyskakuje okno
                         PokazUkryjApp()
                     End If
                 Else
-                    IkonaTray.ShowBalloonTip(5, "Kolektor Połączony", NazwaKolLub & vbNewLine & "Baza: " & DaneKolektora.DataBaseDate, ToolTipIcon.Info)
+                    IkonaTray.ShowBalloonTip(5, "Kolektor Połączony", NazwaLubNumer & vbNewLine & "Baza: " & DaneKolektora.DataBaseDate, ToolTipIcon.Info)
                 End If
             End If
         Else
@@ -1628,7 +1628,7 @@ Public Class FormWeWy
         End If
     End Sub
 
-    Private Sub AktualizujWyswietlDaneKolaktora()
+    Private Sub AktualizujWyswietlDaneKolektora()
         LblNazwaKolektora.Text = DaneKolektora.FriendlyName
         LblNumerSeryjny.Text = DaneKolektora.SerialNumber
         LblWersjaProgramu.Text = DaneKolektora.AppVersion
