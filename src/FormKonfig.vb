@@ -18,11 +18,11 @@ Public Class FormKonfig
 
     Private Sub FormKonfig_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
-            Dim EtDrukKey As RegistryKey
-            EtDrukKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\INSOFT\\PCMWin\\Bazy", False)
+            Dim KluczBaz As RegistryKey
+            KluczBaz = Registry.LocalMachine.OpenSubKey("SOFTWARE\\INSOFT\\PCMWin\\Bazy", False)
             ' Without the PC-Market database list, only the EDI folder and the Save and Cancel
             ' buttons stay usable.
-            If EtDrukKey Is Nothing Then
+            If KluczBaz Is Nothing Then
                 MessageBox.Show("Brak baz PC-Market-a", "Uwaga", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Me.GroupDB.Enabled = False
                 Me.GroupCom.Enabled = False
@@ -35,7 +35,7 @@ Public Class FormKonfig
                 Me.GroupNazwaNiestandard.Enabled = False
             Else
                 Me.ComboPolaczeniePCM.Items.Clear()
-                Me.ComboPolaczeniePCM.Items.AddRange(EtDrukKey.GetSubKeyNames())
+                Me.ComboPolaczeniePCM.Items.AddRange(KluczBaz.GetSubKeyNames())
             End If
         Catch ex As Exception
             MessageBox.Show("Błąd przy sprawdzaniu baz PC-Market-a", "Uwaga", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -81,8 +81,8 @@ Public Class FormKonfig
             Me.ComboAdresIP.Items.Clear()
             Me.ComboAdresIP.Items.Add("(wszystkie adresy lokalne)")
             Dim ListaIP() As System.Net.IPAddress = System.Net.Dns.GetHostEntry(System.Net.Dns.GetHostName()).AddressList
-            For MojeIpiter As Integer = 0 To ListaIP.GetUpperBound(0)
-                Me.ComboAdresIP.Items.Add(ListaIP(MojeIpiter).ToString)
+            For I As Integer = 0 To ListaIP.GetUpperBound(0)
+                Me.ComboAdresIP.Items.Add(ListaIP(I).ToString)
             Next
 
             Me.ComboAdresIP.Text = OdczytParam("Konfiguracja", "Adres IP", "0.0.0.0")
@@ -207,24 +207,24 @@ Public Class FormKonfig
             SQLCmd.CommandText = "SELECT AsId, Nazwa FROM Asort"
             Dim SQLRead As OdbcDataReader
             SQLRead = SQLCmd.ExecuteReader
-            Dim MojNazwa As String
+            Dim NazwaGrupy As String
             While SQLRead.Read
                 ' Appending a space before trimming turns a NULL name into an empty string instead
                 ' of throwing.
-                MojNazwa = (Trim(SQLRead("Nazwa") & " "))
+                NazwaGrupy = (Trim(SQLRead("Nazwa") & " "))
                 ' The group name is the key under "Asortymenty". A missing key gives "False", so
                 ' the group is unchecked. A stored value that is not a Boolean throws, which ends
                 ' the whole load, including the warehouses.
-                Me.CheckedListaGrup.Items.Add(MojNazwa, CType(OdczytParam("Asortymenty", MojNazwa, "False"), Boolean))
+                Me.CheckedListaGrup.Items.Add(NazwaGrupy, CType(OdczytParam("Asortymenty", NazwaGrupy, "False"), Boolean))
             End While
             SQLRead.Close()
 
             SQLCmd.CommandText = "SELECT Nazwa FROM Magazyn"
             SQLRead = SQLCmd.ExecuteReader
-            Dim MojaNazwa As String
+            Dim NazwaMagazynu As String
             While SQLRead.Read
-                MojaNazwa = (Trim(SQLRead("Nazwa") & " "))
-                Me.ComboMagazyn.Items.Add(MojaNazwa)
+                NazwaMagazynu = (Trim(SQLRead("Nazwa") & " "))
+                Me.ComboMagazyn.Items.Add(NazwaMagazynu)
             End While
             SQLRead.Close()
             ' If the saved warehouse is not among the loaded names, the placeholder stays
@@ -283,15 +283,15 @@ Public Class FormKonfig
             If RadioTowZGrup.Checked Then ZapiszParam("Konfiguracja", "Tow z wybranych grup", "Tak") Else ZapiszParam("Konfiguracja", "Tow z wybranych grup", "Nie")
             If RadioUserPass.Checked Then ZapiszParam("Konfiguracja", "Auth", "UserPass") Else ZapiszParam("Konfiguracja", "Auth", "Trust")
 
-            Dim MojaNazwa As Object
+            Dim Grupa As Object
             ' Every listed group is reset to False first, then the checked ones are set to True,
             ' so unchecking a group is saved. Groups no longer in the database keep their old
             ' value.
-            For Each MojaNazwa In CheckedListaGrup.Items
-                ZapiszParam("Asortymenty", CType(MojaNazwa, String), "False")
+            For Each Grupa In CheckedListaGrup.Items
+                ZapiszParam("Asortymenty", CType(Grupa, String), "False")
             Next
-            For Each MojaNazwa In CheckedListaGrup.CheckedItems
-                ZapiszParam("Asortymenty", CType(MojaNazwa, String), "True")
+            For Each Grupa In CheckedListaGrup.CheckedItems
+                ZapiszParam("Asortymenty", CType(Grupa, String), "True")
             Next
             ZapiszParam("Konfiguracja", "Magazyn", ComboMagazyn.Text)
             ZapiszParam("Konfiguracja", "Użyj niestandardowej nazwy towaru", IIf(CheckUzyjNazwyNiestandard.Checked, "Tak", "Nie"))
@@ -400,12 +400,12 @@ Public Class FormKonfig
             ' The checked group names are joined with OR inside one subquery, with quotes doubled.
             ' If no group is checked, the group filter is skipped entirely.
             If Me.RadioTowZGrup.Checked And Me.CheckedListaGrup.CheckedItems.Count > 0 Then
-                Dim MojaNazwa As Object
-                Dim TekstLet As String = " Nazwa = "
+                Dim Grupa As Object
+                Dim Lacznik As String = " Nazwa = "
                 MojSQL &= " AND T.AsId IN ( SELECT AsId FROM Asort WHERE "
-                For Each MojaNazwa In CheckedListaGrup.CheckedItems
-                    MojSQL &= TekstLet & "'" & MojaNazwa.ToString.Replace("'", "''") & "'"
-                    TekstLet = " OR Nazwa = "
+                For Each Grupa In CheckedListaGrup.CheckedItems
+                    MojSQL &= Lacznik & "'" & Grupa.ToString.Replace("'", "''") & "'"
+                    Lacznik = " OR Nazwa = "
                 Next
                 MojSQL &= " ) "
             End If
@@ -443,42 +443,42 @@ Public Class FormKonfig
         Try
             Try
                 Driver = ""
-                Dim MyKluczKey As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\ODBC\\ODBC.INI\\" & ComboPolaczeniePCM.Text, False)
-                If MyKluczKey Is Nothing Then
-                    Dim MyKluczKey1 As RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\\ODBC\\ODBC.INI\\" & ComboPolaczeniePCM.Text, False)
-                    If MyKluczKey1 Is Nothing Then
+                Dim KluczDSN As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\ODBC\\ODBC.INI\\" & ComboPolaczeniePCM.Text, False)
+                If KluczDSN Is Nothing Then
+                    Dim KluczDSNUzytkownika As RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\\ODBC\\ODBC.INI\\" & ComboPolaczeniePCM.Text, False)
+                    If KluczDSNUzytkownika Is Nothing Then
                         MessageBox.Show("Brak ODBC PC-Market-a dla bazy " & ComboPolaczeniePCM.Text)
                         ' Leaving here skips both the default driver and the list reload, so
                         ' Driver stays empty.
                         Exit Sub
                     Else
-                        BazaSQL = CType(MyKluczKey1.GetValue("Database"), String)
-                        SerwerSQL = CType(MyKluczKey1.GetValue("Server"), String)
+                        BazaSQL = CType(KluczDSNUzytkownika.GetValue("Database"), String)
+                        SerwerSQL = CType(KluczDSNUzytkownika.GetValue("Server"), String)
                         Try
-                            Dim MyKluczKey2 As RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\\ODBC\\ODBC.INI\\ODBC Data Sources", False)
-                            If Not (MyKluczKey2 Is Nothing) Then
-                                Driver = CType(MyKluczKey2.GetValue(ComboPolaczeniePCM.Text), String)
+                            Dim KluczZrodelUzytkownika As RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\\ODBC\\ODBC.INI\\ODBC Data Sources", False)
+                            If Not (KluczZrodelUzytkownika Is Nothing) Then
+                                Driver = CType(KluczZrodelUzytkownika.GetValue(ComboPolaczeniePCM.Text), String)
                             End If
-                            MyKluczKey2.Close()
+                            KluczZrodelUzytkownika.Close()
                         Catch ex As Exception
                         End Try
 
                     End If
-                    MyKluczKey1.Close()
+                    KluczDSNUzytkownika.Close()
 
                 Else
-                    BazaSQL = CType(MyKluczKey.GetValue("Database"), String)
-                    SerwerSQL = CType(MyKluczKey.GetValue("Server"), String)
+                    BazaSQL = CType(KluczDSN.GetValue("Database"), String)
+                    SerwerSQL = CType(KluczDSN.GetValue("Server"), String)
                     Try
-                        Dim MyKluczKey3 As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\ODBC\\ODBC.INI\\ODBC Data Sources", False)
-                        If Not (MyKluczKey3 Is Nothing) Then
-                            Driver = CType(MyKluczKey3.GetValue(ComboPolaczeniePCM.Text), String)
+                        Dim KluczZrodel As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\ODBC\\ODBC.INI\\ODBC Data Sources", False)
+                        If Not (KluczZrodel Is Nothing) Then
+                            Driver = CType(KluczZrodel.GetValue(ComboPolaczeniePCM.Text), String)
                         End If
-                        MyKluczKey3.Close()
+                        KluczZrodel.Close()
                     Catch ex As Exception
                     End Try
                 End If
-                If MyKluczKey IsNot Nothing Then MyKluczKey.Close()
+                If KluczDSN IsNot Nothing Then KluczDSN.Close()
 
             Catch ex As Exception
                 MessageBox.Show("Błąd przy sprawdzaniu baz PC-Market-a")
